@@ -1,0 +1,27 @@
+Imports DevComponents.DotNetBar
+Imports DevComponents.DotNetBar.Controls
+
+Public Class SearchBoxSetDelKeyTests
+    <Fact>
+    Public Sub DelShortcutIsClearedWhileTheSearchBoxHasFocusAndAddedBackOnLeave()
+        Dim Item As New ButtonItem()
+        Dim Button As New ButtonX()
+        For Each Target As Object In {Item, Button}
+            Target.Shortcuts.Add(eShortcut.Del)
+            Using Form As New Form()
+                Dim SearchBox As New TextBoxX()
+                Dim Other As New TextBox()
+                Form.Controls.AddRange({SearchBox, Other})
+                SearchBoxSetDelKey.SetEnterAndLeaveEvents(SearchBox, Target)
+                Form.Show()
+
+                Form.ActiveControl = SearchBox
+                Assert.Equal(0, Target.Shortcuts.Count)
+
+                Form.ActiveControl = Other
+                Assert.Equal(1, Target.Shortcuts.Count)
+                Assert.Equal(eShortcut.Del, Target.Shortcuts(0))
+            End Using
+        Next
+    End Sub
+End Class
