@@ -34,11 +34,13 @@ Public Class PinToTask
         ' DeletePinToTaskbarRegistry then removes it again on each way out.
         PinToTaskbarRegistry()
 
+        Dim VerbStr As String = ""
+        GetVerbFromShell32(Shell32VerbID.PinToTaskbar, VerbStr)
         Try
             Dim objShell = CreateObject("Shell.Application")
             Dim objFolder = objShell.Namespace(EXEOrEXELNKFileName)
             For Each i In objFolder.Items
-                If i.Name = GetVerbFromShell32(Shell32VerbID.PinToTaskbar, "") Then
+                If i.Name = VerbStr Then
 
                     i.InvokeVerb()
                     DeletePinToTaskbarRegistry()
@@ -58,11 +60,13 @@ Public Class PinToTask
 
         PinToTaskbarRegistry()
 
+        Dim VerbStr As String = ""
+        GetVerbFromShell32(Shell32VerbID.UnpinFromTaskbar, VerbStr)
         Try
             Dim objShell = CreateObject("Shell.Application")
             Dim objFolder = objShell.Namespace(EXEOrEXELNKFileName)
             For Each i In objFolder.Items
-                If i.Name = GetVerbFromShell32(Shell32VerbID.PinToTaskbar, "") Then
+                If i.Name = VerbStr Then
                     i.InvokeVerb()
                     DeletePinToTaskbarRegistry()
                     Return True
@@ -90,7 +94,7 @@ Public Class PinToTask
     Private Shared Sub DeletePinToTaskbarRegistry()
         ' This deletes the whole per-user Taskbar applet key, including any values it held before
         ' the pin.
-        Registry.CurrentUser.DeleteSubKeyTree("Software\Microsoft\Windows\CurrentVersion\Applets\Taskbar")
+        Registry.CurrentUser.DeleteSubKeyTree("Software\Microsoft\Windows\CurrentVersion\Applets\Taskbar", False)
     End Sub
     Public Shared Function PinEXEOrEXELNKToStartScreen(ByVal EXEOrEXELNKFileName As String) As Boolean
 
