@@ -4,6 +4,7 @@ Namespace DevComponents.AdvTree
         Inherits Control
 
         Public ReadOnly Property Columns As New List(Of ColumnHeader)
+        Public ReadOnly Property Nodes As New List(Of Node)
         Public Property NodeSpacing As Integer
     End Class
 
