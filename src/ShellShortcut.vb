@@ -30,8 +30,8 @@ Public Class ShellShortcut
         For Each StringFlag As Integer In {&H4, &H8, &H10, &H20}
             If (LinkFlags And StringFlag) <> 0 Then
                 Dim ByteCount As Integer = BitConverter.ToUInt16(Data, Offset) * If(IsUnicode, 2, 1)
-                Dim Encoding As Encoding = If(IsUnicode, Encoding.Unicode, Encoding.Default)
-                If StringFlag = &H20 Then Arguments = Encoding.GetString(Data, Offset + 2, ByteCount)
+                Dim TextEncoding As Encoding = If(IsUnicode, Encoding.Unicode, Encoding.Default)
+                If StringFlag = &H20 Then Arguments = TextEncoding.GetString(Data, Offset + 2, ByteCount)
                 Offset += 2 + ByteCount
             End If
         Next
