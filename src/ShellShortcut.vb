@@ -27,10 +27,10 @@ Public Class ShellShortcut
         ' String data, each present as its flag says and in this order: name, relative path,
         ' working directory, arguments. Each is a character count, then ANSI or Unicode text.
         Dim IsUnicode As Boolean = (LinkFlags And &H80) <> 0
+        Dim TextEncoding As Encoding = If(IsUnicode, Encoding.Unicode, Encoding.Default)
         For Each StringFlag As Integer In {&H4, &H8, &H10, &H20}
             If (LinkFlags And StringFlag) <> 0 Then
                 Dim ByteCount As Integer = BitConverter.ToUInt16(Data, Offset) * If(IsUnicode, 2, 1)
-                Dim TextEncoding As Encoding = If(IsUnicode, Encoding.Unicode, Encoding.Default)
                 If StringFlag = &H20 Then Arguments = TextEncoding.GetString(Data, Offset + 2, ByteCount)
                 Offset += 2 + ByteCount
             End If

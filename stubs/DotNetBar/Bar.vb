@@ -18,8 +18,9 @@ Namespace DevComponents.DotNetBar
             MyBase.OnPaint(e)
             Dim Left As Integer = 0
             For Each Item As BaseItem In Items
-                TextRenderer.DrawText(e.Graphics, Item.Text, Font, New Rectangle(New Point(Left, 0), Item.Size), ForeColor)
-                Left += Item.Size.Width
+                Dim ItemSize As Size = Item.Size
+                TextRenderer.DrawText(e.Graphics, Item.Text, Font, New Rectangle(New Point(Left, 0), ItemSize), ForeColor)
+                Left += ItemSize.Width
             Next
         End Sub
     End Class

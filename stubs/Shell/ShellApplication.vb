@@ -18,9 +18,14 @@ End Class
 
 Public Class ShellFile
     Private ReadOnly FileName As String
+    ''' <summary>
+    ''' The name of the file's shortcut when pinned: its name with .lnk.
+    ''' </summary>
+    Private ReadOnly LinkName As String
 
     Public Sub New(FileName As String)
         Me.FileName = FileName
+        LinkName = Path.ChangeExtension(Path.GetFileName(FileName), ".lnk")
     End Sub
 
     ''' <summary>
@@ -28,7 +33,7 @@ Public Class ShellFile
     ''' then "Pin to Start".
     ''' </summary>
     Public Function Items() As List(Of ShellVerb)
-        Dim Pinned As String = Path.Combine(UserPinned("TaskBar"), Path.ChangeExtension(Path.GetFileName(FileName), ".lnk"))
+        Dim Pinned As String = Path.Combine(UserPinned("TaskBar"), LinkName)
         Dim Verbs As New List(Of ShellVerb)
         If File.Exists(Pinned) Then
             Verbs.Add(New ShellVerb("Unpin from taskbar", Sub() File.Delete(Pinned)))
@@ -48,7 +53,7 @@ Public Class ShellFile
     ''' base path is the file's full path.
     ''' </summary>
     Private Sub PutShortcut(Folder As String)
-        Dim LinkFileName As String = Path.Combine(Directory.CreateDirectory(UserPinned(Folder)).FullName, Path.ChangeExtension(Path.GetFileName(FileName), ".lnk"))
+        Dim LinkFileName As String = Path.Combine(Directory.CreateDirectory(UserPinned(Folder)).FullName, LinkName)
         If Path.GetExtension(FileName).ToLower() = ".lnk" Then
             File.Copy(FileName, LinkFileName, True)
             Return
