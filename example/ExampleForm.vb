@@ -34,7 +34,7 @@ Public Class ExampleForm
 
         ListView.Columns.Add("Name", 120)
         ListView.Columns.Add("Size", 60)
-        For Each Title As String In {"Name", "Size"}
+        For ColumnNumber As Integer = 1 To 2
             Dim Column As New AdvTree.ColumnHeader()
             Column.Width.Absolute = 100
             Tree.Columns.Add(Column)
