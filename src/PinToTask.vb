@@ -18,7 +18,7 @@ Public Class PinToTask
             LibHandle = LoadLibrary(Environment.ExpandEnvironmentVariables("%SystemRoot%\System32\shell32.dll"))
             ' LoadString returns 0 when the string ID is not present in shell32.
             If LoadString(LibHandle, VerbID, Buffer, Buffer.Capacity + 1) = 0 Then
-
+                FreeLibrary(LibHandle)
                 Return False
             Else
                 FreeLibrary(LibHandle)
@@ -38,11 +38,11 @@ Public Class PinToTask
         GetVerbFromShell32(Shell32VerbID.PinToTaskbar, VerbStr)
         Try
             Dim objShell = CreateObject("Shell.Application")
-            Dim objFolder = objShell.Namespace(EXEOrEXELNKFileName)
-            For Each i In objFolder.Items
+            Dim objFolder = objShell.Namespace(IO.Path.GetDirectoryName(EXEOrEXELNKFileName))
+            For Each i In objFolder.ParseName(IO.Path.GetFileName(EXEOrEXELNKFileName)).Verbs
                 If i.Name = VerbStr Then
 
-                    i.InvokeVerb()
+                    i.DoIt()
                     DeletePinToTaskbarRegistry()
                     Return True
                 End If
@@ -64,10 +64,10 @@ Public Class PinToTask
         GetVerbFromShell32(Shell32VerbID.UnpinFromTaskbar, VerbStr)
         Try
             Dim objShell = CreateObject("Shell.Application")
-            Dim objFolder = objShell.Namespace(EXEOrEXELNKFileName)
-            For Each i In objFolder.Items
+            Dim objFolder = objShell.Namespace(IO.Path.GetDirectoryName(EXEOrEXELNKFileName))
+            For Each i In objFolder.ParseName(IO.Path.GetFileName(EXEOrEXELNKFileName)).Verbs
                 If i.Name = VerbStr Then
-                    i.InvokeVerb()
+                    i.DoIt()
                     DeletePinToTaskbarRegistry()
                     Return True
                 End If
@@ -106,10 +106,10 @@ Public Class PinToTask
         End If
         Try
             Dim objShell = CreateObject("Shell.Application")
-            Dim objFolder = objShell.Namespace(EXEOrEXELNKFileName)
-            For Each i In objFolder.Items
+            Dim objFolder = objShell.Namespace(IO.Path.GetDirectoryName(EXEOrEXELNKFileName))
+            For Each i In objFolder.ParseName(IO.Path.GetFileName(EXEOrEXELNKFileName)).Verbs
                 If i.Name = VerbStr Then
-                    i.InvokeVerb()
+                    i.DoIt()
                     Return True
                 End If
             Next

@@ -3,16 +3,17 @@ Imports DevComponents.DotNetBar.Controls
 
 Public Class SearchBoxSetDelKey
     ''' <summary>
-    ''' Shared, so all hooked search boxes use one control, and each call replaces it.
+    ''' The control that each hooked search box quiets, found by the box that raises the event.
     ''' </summary>
-    Private Shared delShortcutItem
+    Private Shared delShortcutItems As New Dictionary(Of Object, Object)
     Public Shared Sub SetEnterAndLeaveEvents(ByVal FindTextBox As TextBoxX, ByVal HaveDelShortcutControl As Object)
-        delShortcutItem = HaveDelShortcutControl
+        delShortcutItems(FindTextBox) = HaveDelShortcutControl
         AddHandler FindTextBox.Enter, AddressOf SearchBoxEnterEventHandle
         AddHandler FindTextBox.Leave, AddressOf SearchBoxLeaveEventHandle
     End Sub
 
     Private Shared Sub SearchBoxEnterEventHandle(sender As Object, e As EventArgs)
+        Dim delShortcutItem = delShortcutItems(sender)
         ' Only one cast fits, so the control may be a ButtonItem or ButtonX; the other throws and
         ' is ignored.
         Try : CType(delShortcutItem, ButtonItem).Shortcuts.Clear() : Catch ex As Exception : End Try
@@ -21,6 +22,7 @@ Public Class SearchBoxSetDelKey
 
 
     Private Shared Sub SearchBoxLeaveEventHandle(sender As Object, e As EventArgs)
+        Dim delShortcutItem = delShortcutItems(sender)
         ' Restores only Del, not every shortcut cleared on Enter.
         Try : CType(delShortcutItem, ButtonItem).Shortcuts.Add(eShortcut.Del) : Catch ex As Exception : End Try
         Try : Dim LoopVariableD = CType(delShortcutItem, ButtonX).Shortcuts.Add(eShortcut.Del) : Catch ex As Exception : End Try

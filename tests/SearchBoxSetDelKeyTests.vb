@@ -24,4 +24,24 @@ Public Class SearchBoxSetDelKeyTests
             End Using
         Next
     End Sub
+
+    <Fact>
+    Public Sub EachSearchBoxQuietsOnlyItsOwnControl()
+        Dim FirstButton As New ButtonItem()
+        Dim SecondButton As New ButtonItem()
+        FirstButton.Shortcuts.Add(eShortcut.Del)
+        SecondButton.Shortcuts.Add(eShortcut.Del)
+        Using Form As New Form()
+            Dim FirstBox As New TextBoxX()
+            Dim SecondBox As New TextBoxX()
+            Form.Controls.AddRange({FirstBox, SecondBox})
+            SearchBoxSetDelKey.SetEnterAndLeaveEvents(FirstBox, FirstButton)
+            SearchBoxSetDelKey.SetEnterAndLeaveEvents(SecondBox, SecondButton)
+            Form.Show()
+
+            Form.ActiveControl = FirstBox
+            Assert.Equal(0, FirstButton.Shortcuts.Count)
+            Assert.Equal(1, SecondButton.Shortcuts.Count)
+        End Using
+    End Sub
 End Class

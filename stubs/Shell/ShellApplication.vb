@@ -1,6 +1,6 @@
-' Stand-in for the Windows shell's Shell.Application object. Namespace(file) lists the verbs that
-' pin a file to the taskbar or Start, and invoking one puts a shortcut into the user's
-' User Pinned folder or takes it away.
+' Stand-in for the Windows shell's Shell.Application object. Namespace(folder).ParseName(file).Verbs
+' lists the verbs that pin a file to the taskbar or Start, and DoIt on one puts a shortcut into the
+' user's User Pinned folder or takes it away.
 Imports System.IO
 Imports System.Runtime.InteropServices
 Imports System.Text
@@ -8,11 +8,27 @@ Imports System.Text
 <ProgId("Shell.Application")>
 Public Class ShellApplication
     ''' <summary>
-    ''' Nothing when the file doesn't exist, as the shell does.
+    ''' Nothing when the folder doesn't exist, as the shell does.
     ''' </summary>
-    Public Function [Namespace](FileName As String) As ShellFile
-        If Not File.Exists(FileName) Then Return Nothing
-        Return New ShellFile(Path.GetFullPath(FileName))
+    Public Function [Namespace](FolderName As String) As ShellFolder
+        If Not Directory.Exists(FolderName) Then Return Nothing
+        Return New ShellFolder(Path.GetFullPath(FolderName))
+    End Function
+End Class
+
+Public Class ShellFolder
+    Private ReadOnly FolderName As String
+
+    Public Sub New(FolderName As String)
+        Me.FolderName = FolderName
+    End Sub
+
+    ''' <summary>
+    ''' Nothing when the folder holds no such file, as the shell does.
+    ''' </summary>
+    Public Function ParseName(Name As String) As ShellFile
+        If Not File.Exists(Path.Combine(FolderName, Name)) Then Return Nothing
+        Return New ShellFile(Path.Combine(FolderName, Name))
     End Function
 End Class
 
@@ -32,16 +48,16 @@ Public Class ShellFile
     ''' "Pin to taskbar", or "Unpin from taskbar" when a shortcut named after the file is pinned;
     ''' then "Pin to Start".
     ''' </summary>
-    Public Function Items() As List(Of ShellVerb)
+    Public Function Verbs() As List(Of ShellVerb)
         Dim Pinned As String = Path.Combine(UserPinned("TaskBar"), LinkName)
-        Dim Verbs As New List(Of ShellVerb)
+        Dim VerbList As New List(Of ShellVerb)
         If File.Exists(Pinned) Then
-            Verbs.Add(New ShellVerb("Unpin from taskbar", Sub() File.Delete(Pinned)))
+            VerbList.Add(New ShellVerb("Unpin from taskbar", Sub() File.Delete(Pinned)))
         Else
-            Verbs.Add(New ShellVerb("Pin to taskbar", Sub() PutShortcut("TaskBar")))
+            VerbList.Add(New ShellVerb("Pin to taskbar", Sub() PutShortcut("TaskBar")))
         End If
-        Verbs.Add(New ShellVerb("Pin to Start", Sub() PutShortcut("StartMenu")))
-        Return Verbs
+        VerbList.Add(New ShellVerb("Pin to Start", Sub() PutShortcut("StartMenu")))
+        Return VerbList
     End Function
 
     Private Shared Function UserPinned(Folder As String) As String
@@ -88,7 +104,7 @@ Public Class ShellVerb
         Me.Action = Action
     End Sub
 
-    Public Sub InvokeVerb()
+    Public Sub DoIt()
         Action()
     End Sub
 End Class
