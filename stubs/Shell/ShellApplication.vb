@@ -27,8 +27,9 @@ Public Class ShellFolder
     ''' Nothing when the folder holds no such file, as the shell does.
     ''' </summary>
     Public Function ParseName(Name As String) As ShellFile
-        If Not File.Exists(Path.Combine(FolderName, Name)) Then Return Nothing
-        Return New ShellFile(Path.Combine(FolderName, Name))
+        Dim FileName As String = Path.Combine(FolderName, Name)
+        If Not File.Exists(FileName) Then Return Nothing
+        Return New ShellFile(FileName)
     End Function
 End Class
 
