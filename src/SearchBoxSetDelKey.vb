@@ -25,7 +25,7 @@ Public Class SearchBoxSetDelKey
         Dim delShortcutItem = delShortcutItems(sender)
         ' Restores only Del, not every shortcut cleared on Enter.
         Try : CType(delShortcutItem, ButtonItem).Shortcuts.Add(eShortcut.Del) : Catch ex As Exception : End Try
-        Try : Dim LoopVariableD = CType(delShortcutItem, ButtonX).Shortcuts.Add(eShortcut.Del) : Catch ex As Exception : End Try
+        Try : CType(delShortcutItem, ButtonX).Shortcuts.Add(eShortcut.Del) : Catch ex As Exception : End Try
     End Sub
 
 
