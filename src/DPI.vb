@@ -50,11 +50,11 @@ Public Class DPI
 
             For Each btn As DevComponents.DotNetBar.BaseItem In BarName.Items
                 If TypeOf btn Is DevComponents.DotNetBar.ButtonItem Then
-                    Dim btnBeta As DevComponents.DotNetBar.ButtonItem = btn
+                    Dim btnItem As DevComponents.DotNetBar.ButtonItem = btn
                     If btn.Size.Width < BarButtonMinWidth_DPIScale Then
                         ' FixedSize gets 96-DPI values: the unscaled minimum width and the current
                         ' height divided by the scale.
-                        btnBeta.FixedSize = New Size(BarButtonMinWidth, btnBeta.Size.Height / DPIScale)
+                        btnItem.FixedSize = New Size(BarButtonMinWidth, btnItem.Size.Height / DPIScale)
                     End If
                 End If
             Next
@@ -168,13 +168,13 @@ Public Class DPI
         End If
 
         Dim BaseNodeHeight As Int16 = 15
-        Dim NodeHeightDIff As Int16
+        Dim NodeHeightDiff As Int16
         If AdvTreeNodeHeight > BaseNodeHeight Then
-            NodeHeightDIff = AdvTreeNodeHeight - BaseNodeHeight
+            NodeHeightDiff = AdvTreeNodeHeight - BaseNodeHeight
 
             ' Conversion to Int16 rounds. For example, the default 19 gives a difference of 4,
             ' which becomes 6 at scale 1.5 and 5 at scale 1.25.
-            Dim ComputedNodeHeight As Int16 = NodeHeightDIff * DPI.GetDPIScale
+            Dim ComputedNodeHeight As Int16 = NodeHeightDiff * DPI.GetDPIScale
 
             ' An even value is split equally (6 gives 3 and 3). With an odd value the extra pixel
             ' goes to the bottom (5 gives 2 and 3).
@@ -198,13 +198,13 @@ Public Class DPI
         End If
 
         Dim BaseNodeHeight As Int16 = 15
-        Dim NodeHeightDIff As Int16
+        Dim NodeHeightDiff As Int16
         If nodeHeight > BaseNodeHeight Then
-            NodeHeightDIff = nodeHeight - BaseNodeHeight
+            NodeHeightDiff = nodeHeight - BaseNodeHeight
 
             ' Works like the overload above, but takes the height as a parameter instead of
             ' reading the stored setting.
-            Dim ComputedNodeHeight As Int16 = NodeHeightDIff * DPI.GetDPIScale
+            Dim ComputedNodeHeight As Int16 = NodeHeightDiff * DPI.GetDPIScale
 
             If MathClass.IsEven(ComputedNodeHeight) Then
                 node.Style.PaddingTop = ComputedNodeHeight / 2
