@@ -12,13 +12,13 @@ Public Class DPI
 
             Registry.CurrentUser.DeleteSubKeyTree("Control Panel\Desktop\WindowMetrics", False)
 
-            REG_DWORD_SetValue(Registry.CurrentUser, "Control Panel\Desktop", "LogPixels", DPIValue, -2)
+            REG_DWORD_SetValue(Registry.CurrentUser, "Control Panel\Desktop", "LogPixels", DPIValue, TriState.UseDefault)
 
             ' Win8DpiScaling is 0 only at 96 DPI (100%) and 1 for every other value.
             If DPIValue = 96 Then
-                REG_DWORD_SetValue(Registry.CurrentUser, "Control Panel\Desktop", "Win8DpiScaling", 0, -2)
+                REG_DWORD_SetValue(Registry.CurrentUser, "Control Panel\Desktop", "Win8DpiScaling", 0, TriState.UseDefault)
             Else
-                REG_DWORD_SetValue(Registry.CurrentUser, "Control Panel\Desktop", "Win8DpiScaling", 1, -2)
+                REG_DWORD_SetValue(Registry.CurrentUser, "Control Panel\Desktop", "Win8DpiScaling", 1, TriState.UseDefault)
             End If
 
         End Set
@@ -141,7 +141,7 @@ Public Class DPI
             Return REG_DWORD_GetValue(Registry.CurrentUser, RegistryLocation, "AdvTreeNodeSpacing", 0)
         End Get
         Set(Value As Int16)
-            REG_DWORD_SetValue(Registry.CurrentUser, RegistryLocation, "AdvTreeNodeSpacing", Value, -2)
+            REG_DWORD_SetValue(Registry.CurrentUser, RegistryLocation, "AdvTreeNodeSpacing", Value, TriState.UseDefault)
         End Set
     End Property
 
@@ -155,7 +155,7 @@ Public Class DPI
             Return REG_DWORD_GetValue(Registry.CurrentUser, RegistryLocation, "AdvTreeNodeHeight", 19)
         End Get
         Set(Value As Int16)
-            REG_DWORD_SetValue(Registry.CurrentUser, RegistryLocation, "AdvTreeNodeHeight", Value, -2)
+            REG_DWORD_SetValue(Registry.CurrentUser, RegistryLocation, "AdvTreeNodeHeight", Value, TriState.UseDefault)
         End Set
     End Property
 
