@@ -83,11 +83,11 @@ Public Class PinToTask
     End Function
     Private Shared Sub PinToTaskbarRegistry()
 
-        Dim a As String = REG_SZ_GetValue(Registry.LocalMachine, "Software\Microsoft\Windows\CurrentVersion\Applets\Taskbar", "PinTarget", "")
+        Dim PinTarget As String = REG_SZ_GetValue(Registry.LocalMachine, "Software\Microsoft\Windows\CurrentVersion\Applets\Taskbar", "PinTarget", "")
 
-        If a <> "" Then
+        If PinTarget <> "" Then
             ' The value is copied only when the machine value is not empty.
-            REG_SZ_SetValue(Registry.CurrentUser, "Software\Microsoft\Windows\CurrentVersion\Applets\Taskbar", "PinTarget", a, False)
+            REG_SZ_SetValue(Registry.CurrentUser, "Software\Microsoft\Windows\CurrentVersion\Applets\Taskbar", "PinTarget", PinTarget, False)
         End If
 
     End Sub
