@@ -124,11 +124,11 @@ Public Class PinToTask
         Try
             ' Both the target path and the arguments must match, compared without regard to case.
             ' Environment variables are expanded only in FullPath.
-            Dim FileList() As String = IO.Directory.GetFiles(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).ToString + "\Microsoft\Internet Explorer\Quick Launch\User Pinned\TaskBar", "*.lnk")
+            Dim FileList() As String = IO.Directory.GetFiles(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\Microsoft\Internet Explorer\Quick Launch\User Pinned\TaskBar", "*.lnk")
             For Each LinkFileName As String In FileList
                 Dim SS As New ShellShortcut(LinkFileName)
                 If SS.Path.ToLower = Environment.ExpandEnvironmentVariables(FullPath).ToLower Then
-                    If SS.Arguments.ToLower = (Arguments.ToLower) Then Return True
+                    If SS.Arguments.ToLower = Arguments.ToLower Then Return True
                 End If
             Next
 
@@ -147,7 +147,7 @@ Public Class PinToTask
             Dim SourceFileFullPath As String = SSSourceFile.Path
             Dim SourceArguments As String = SSSourceFile.Arguments
 
-            Dim FileList() As String = IO.Directory.GetFiles(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).ToString + "\Microsoft\Internet Explorer\Quick Launch\User Pinned\TaskBar", "*.lnk")
+            Dim FileList() As String = IO.Directory.GetFiles(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\Microsoft\Internet Explorer\Quick Launch\User Pinned\TaskBar", "*.lnk")
             For Each LinkFileName As String In FileList
                 Dim SS As New ShellShortcut(LinkFileName)
                 If SS.Path.ToLower = SourceFileFullPath.ToLower Then
