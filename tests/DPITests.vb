@@ -32,15 +32,15 @@ Public Class DPITests
 
     <Fact>
     Public Sub SettingTheDPIWritesLogPixelsAndWin8DpiScalingAndDropsWindowMetrics()
-        For Each Case_ In {New With {.Dpi = 120, .Scaling = 1}, New With {.Dpi = 96, .Scaling = 0}}
+        For Each Setting In {New With {.Dpi = 120, .Scaling = 1}, New With {.Dpi = 96, .Scaling = 0}}
             SetAppliedDPI(144)
-            DPI.AppliedDPI = Case_.Dpi
+            DPI.AppliedDPI = Setting.Dpi
 
             Assert.Null(Registry.CurrentUser.OpenSubKey(WindowMetrics))
             Using Desktop As RegistryKey = Registry.CurrentUser.OpenSubKey("Control Panel\Desktop")
-                Assert.Equal(Case_.Dpi, Desktop.GetValue("LogPixels"))
+                Assert.Equal(Setting.Dpi, Desktop.GetValue("LogPixels"))
                 Assert.Equal(RegistryValueKind.DWord, Desktop.GetValueKind("LogPixels"))
-                Assert.Equal(Case_.Scaling, Desktop.GetValue("Win8DpiScaling"))
+                Assert.Equal(Setting.Scaling, Desktop.GetValue("Win8DpiScaling"))
                 Assert.Equal(RegistryValueKind.DWord, Desktop.GetValueKind("Win8DpiScaling"))
             End Using
         Next
